@@ -1,0 +1,108 @@
+Imports System.Net.Sockets
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs the instrument stand-in as its own process, as the README starts it, and keeps what it writes:
+''' each command it receives.
+''' </summary>
+Public Class instrument_standin
+    Implements IDisposable
+
+    Dim standin_process As Process
+    Dim written As New List(Of String)
+
+    Public Sub New(ParamArray settings() As String)
+        Dim start As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Instrument.exe") & """ " & String.Join(" ", settings))
+        start.UseShellExecute = False
+        start.RedirectStandardInput = True
+        start.RedirectStandardOutput = True
+        standin_process = Process.Start(start)
+        AddHandler standin_process.OutputDataReceived, Sub(sender, e)
+                                                           SyncLock written
+                                                               If (e.Data IsNot Nothing) Then written.Add(e.Data)
+                                                           End SyncLock
+                                                       End Sub
+        standin_process.BeginOutputReadLine()
+        Assert.True(ui.wait_for(Function() lines().Contains("listening on 127.0.0.1:10733"), 10000), "the stand-in did not start")
+    End Sub
+
+    Public Function lines() As List(Of String)
+        SyncLock written
+            Return New List(Of String)(written)
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Sets an applied level, as typed in the stand-in's terminal.
+    ''' </summary>
+    Public Sub apply(ByVal setting As String)
+        standin_process.StandardInput.WriteLine(setting)
+        ui.wait_for(Function() False, 100)
+    End Sub
+
+    ''' <summary>
+    ''' Asks the stand-in over its own connection, while the program is disconnected.
+    ''' </summary>
+    Public Function query(ByVal command As String) As String
+        Using link As New TcpClient("127.0.0.1", 10733)
+            Dim send_data As Byte() = System.Text.Encoding.ASCII.GetBytes(command & vbLf)
+            link.GetStream.Write(send_data, 0, send_data.Length)
+            Return New IO.StreamReader(link.GetStream).ReadLine()
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        standin_process.Kill()
+        standin_process.WaitForExit()
+    End Sub
+End Class
+
+Public Module ui
+    ''' <summary>
+    ''' Pumps the window's messages, so Timer1 ticks, until the condition holds or the time runs out.
+    ''' </summary>
+    Public Function wait_for(ByVal condition As Func(Of Boolean), Optional ByVal timeout_ms As Integer = 5000) As Boolean
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until condition() Or (waited.ElapsedMilliseconds > timeout_ms)
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return condition()
+    End Function
+
+    ''' <summary>
+    ''' Clicks the button and closes each message box that the click opens; returns their captions and
+    ''' texts.
+    ''' </summary>
+    Public Function click(ByVal button As Button) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim closer As New Timer()
+        closer.Interval = 100
+        AddHandler closer.Tick, Sub()
+                                    For Each message_box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) Not TypeOf f Is Form1).ToList()
+                                        Dim text_field = message_box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                        shown.Add(message_box.Text & ": " & If(text_field Is Nothing, "", text_field.GetValue(message_box)))
+                                        message_box.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        button.PerformClick()
+        closer.Dispose()
+        Return shown
+    End Function
+
+    Public Function open_form() As Form1
+        Dim form As New Form1()
+        form.Show()
+        Return form
+    End Function
+
+    ''' <summary>
+    ''' Types the stand-in's address in the IP box, which chooses LAN, and presses CONNECT.
+    ''' </summary>
+    Public Function connect_lan(ByVal form As Form1) As List(Of String)
+        form.EnetIPAddrBox.Text = "127.0.0.1"
+        Return click(form.Button_Connect)
+    End Function
+End Module
