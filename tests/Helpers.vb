@@ -99,6 +99,42 @@ Public Module ui
     End Function
 
     ''' <summary>
+    ''' The step number that the step's text shows, or 0 when the steps are completed.
+    ''' </summary>
+    Public Function step_number(ByVal form As Form1) As Integer
+        Dim shown As String = form.TextBox_Level_Connections.Text
+        If (Not shown.StartsWith("Adjustment Step ")) Then Return 0
+        Return Integer.Parse(shown.Split(" "c)(2))
+    End Function
+
+    ''' <summary>
+    ''' Waits until the program has read the instrument twice more, so the reading shown follows the
+    ''' latest change.
+    ''' </summary>
+    Public Sub wait_for_readings(ByVal standin As instrument_standin)
+        Dim read_before As Integer = standin.lines().Where(Function(l) l.StartsWith("READ?")).Count()
+        Assert.True(wait_for(Function() standin.lines().Where(Function(l) l.StartsWith("READ?")).Count() > read_before + 1))
+    End Sub
+
+    Public Sub start_step(ByVal form As Form1, ByVal standin As instrument_standin)
+        click(form.Button_Start_Adjustment)
+        wait_for_readings(standin)
+    End Sub
+
+    ''' <summary>
+    ''' Presses START and FINISH ADJUSTMENT STEP until the given step is set up.
+    ''' </summary>
+    Public Sub go_to_step(ByVal form As Form1, ByVal step_shown As Integer)
+        Dim pressed As Integer
+        For pressed = 1 To 12 Step 1
+            If (step_number(form) = step_shown) Then Return
+            click(form.Button_Start_Adjustment)
+            click(form.Button_Start_Adjustment)
+        Next
+        Assert.Equal(step_shown, step_number(form))
+    End Sub
+
+    ''' <summary>
     ''' Types the stand-in's address in the IP box, which chooses LAN, and presses CONNECT.
     ''' </summary>
     Public Function connect_lan(ByVal form As Form1) As List(Of String)
