@@ -1,6 +1,13 @@
 Imports System.IO.Ports
 
 Public Class ConnectTests
+    Private Sub assert_error_leaves_disconnected(ByVal form As Form1, ByVal shown As List(Of String))
+        Assert.Single(shown)
+        Assert.StartsWith("Error: ", shown(0))
+        Assert.Equal("CONNECT", form.Button_Connect.Text)
+        Assert.False(form.GroupBox_Channel.Visible)
+    End Sub
+
     <Fact>
     Public Sub start_shows_the_main_window_disconnected()
         Using form As Form1 = open_form()
@@ -34,11 +41,7 @@ Public Class ConnectTests
     <Fact>
     Public Sub lan_connect_with_no_instrument_shows_the_error()
         Using form As Form1 = open_form()
-            Dim shown As List(Of String) = connect_lan(form)
-            Assert.Single(shown)
-            Assert.StartsWith("Error: ", shown(0))
-            Assert.Equal("CONNECT", form.Button_Connect.Text)
-            Assert.False(form.GroupBox_Channel.Visible)
+            assert_error_leaves_disconnected(form, connect_lan(form))
         End Using
     End Sub
 
@@ -77,11 +80,7 @@ Public Class ConnectTests
         Using form As Form1 = open_form()
             form.RS232PortBox.SelectedIndex = form.RS232PortBox.Items.Add("/dev/no_such_port")
             Assert.True(form.RadioButton_RS232.Checked)
-            Dim shown As List(Of String) = click(form.Button_Connect)
-            Assert.Single(shown)
-            Assert.StartsWith("Error: ", shown(0))
-            Assert.Equal("CONNECT", form.Button_Connect.Text)
-            Assert.False(form.GroupBox_Channel.Visible)
+            assert_error_leaves_disconnected(form, click(form.Button_Connect))
         End Using
     End Sub
 
