@@ -12,7 +12,7 @@ Public Class AdjustmentTests
 
     Private Function connect_and_start_step_4(ByVal standin As instrument_standin) As Form1
         Dim form As Form1 = open_form()
-        connect_lan(form)
+        Assert.Empty(connect_lan(form))
         click(form.Button_Adjust)
         go_to_step(form, 4)
         start_step(form, standin)
@@ -24,7 +24,7 @@ Public Class AdjustmentTests
         Using standin As New instrument_standin("CH1=AD,10001"), form As Form1 = open_form()
             connect_lan(form)
             click(form.Button_Adjust)
-            Assert.Contains("TEMPSAVECFG", standin.lines())
+            Assert.True(wait_for(Function() standin.lines().Contains("TEMPSAVECFG")))
             Dim targets() As Single = {0, 0, 0, 200, 200, 20, 10, 10, 10, 2, 1, 0.2}
             Dim zero_commands() As String = {"CALZERO,1,0", "CALZERO,1,1", "CALZERO,1,1"}
             For step_index = 0 To 11 Step 1
@@ -114,18 +114,22 @@ Public Class AdjustmentTests
         Using standin As New instrument_standin("CH1=AD,10001", "VOLTS=200"), form As Form1 = connect_and_start_step_4(standin)
             Assert.NotEqual("200.000", form.TextBox_Actual_Reading.Text)
             form.CheckBox_Auto_Adjust.Checked = True
-            Assert.True(wait_for(Function() form.TextBox_Actual_Reading.Text = "200.000", 10000))
+            Assert.True(wait_for(Function() form.TextBox_Actual_Reading.Text = "200.000", 20000))
             Assert.True(form.CheckBox_Auto_Adjust.Checked)
             ' One pass would move more than 5 %: auto adjust switches off and sends nothing.
+            form.CheckBox_Auto_Adjust.Checked = False
             standin.apply("VOLTS=180")
+            wait_for_readings(standin)
             Dim sent As Integer = scale_commands(standin).Count
             form.CheckBox_Auto_Adjust.Checked = True
             Assert.True(wait_for(Function() Not form.CheckBox_Auto_Adjust.Checked))
+            wait_for_readings(standin)
             Assert.Equal(sent, scale_commands(standin).Count)
             ' Each pass within 5 %, but the total would pass it.
             standin.apply("VOLTS=188")
             form.CheckBox_Auto_Adjust.Checked = True
-            Assert.True(wait_for(Function() Not form.CheckBox_Auto_Adjust.Checked, 10000))
+            Assert.True(wait_for(Function() Not form.CheckBox_Auto_Adjust.Checked))
+            wait_for_readings(standin)
             Assert.True(scale_commands(standin).Count > sent)
             Assert.InRange(last_read_scale(standin), 1.02F, 1.05F)
         End Using

@@ -34,7 +34,7 @@ Public Class ConnectTests
             Assert.True(form.ButtonSetDateTime.Visible)
             Assert.Equal("DISCONNECT", form.Button_Connect.Text)
             ' All 12 calibration values are read for each fitted channel.
-            Assert.Equal(24, standin.lines().Where(Function(l) l.StartsWith("CAL")).Count())
+            Assert.True(wait_for(Function() standin.lines().Where(Function(l) l.StartsWith("CAL")).Count() = 24))
         End Using
     End Sub
 

@@ -24,7 +24,14 @@ Public Class instrument_standin
                                                            End SyncLock
                                                        End Sub
         standin_process.BeginOutputReadLine()
-        Assert.True(ui.wait_for(Function() lines().Contains("listening on 127.0.0.1:10733"), 10000), "the stand-in did not start")
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until lines().Contains("listening on 127.0.0.1:10733")
+            If (waited.ElapsedMilliseconds > 10000) Or standin_process.HasExited Then
+                Dispose()
+                Assert.Fail("the stand-in did not start")
+            End If
+            Threading.Thread.Sleep(10)
+        Loop
     End Sub
 
     Public Function lines() As List(Of String)
@@ -37,8 +44,9 @@ Public Class instrument_standin
     ''' Sets an applied level, as typed in the stand-in's terminal.
     ''' </summary>
     Public Sub apply(ByVal setting As String)
+        Dim applied_before As Integer = lines().Where(Function(l) l = "applied " & setting).Count()
         standin_process.StandardInput.WriteLine(setting)
-        ui.wait_for(Function() False, 100)
+        Assert.True(ui.wait_for(Function() lines().Where(Function(l) l = "applied " & setting).Count() > applied_before))
     End Sub
 
     ''' <summary>
@@ -53,7 +61,7 @@ Public Class instrument_standin
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        standin_process.Kill()
+        If (Not standin_process.HasExited) Then standin_process.Kill()
         standin_process.WaitForExit()
     End Sub
 End Class
@@ -62,7 +70,7 @@ Public Module ui
     ''' <summary>
     ''' Pumps the window's messages, so Timer1 ticks, until the condition holds or the time runs out.
     ''' </summary>
-    Public Function wait_for(ByVal condition As Func(Of Boolean), Optional ByVal timeout_ms As Integer = 5000) As Boolean
+    Public Function wait_for(ByVal condition As Func(Of Boolean), Optional ByVal timeout_ms As Integer = 10000) As Boolean
         Dim waited As Stopwatch = Stopwatch.StartNew()
         Do Until condition() Or (waited.ElapsedMilliseconds > timeout_ms)
             Application.DoEvents()

@@ -47,7 +47,6 @@ Module Instrument
             apply_setting(arg)
         Next
         Dim listener As New TcpListener(IPAddress.Loopback, 10733)
-        listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         listener.Start()
         Console.WriteLine("listening on 127.0.0.1:10733")
         Dim typed_settings As New Threading.Thread(AddressOf read_typed_settings)
@@ -87,7 +86,9 @@ Module Instrument
                 chnl_sernum(slot) = code_sernum(1)
             Case Else
                 Console.WriteLine("settings: CH1=AD,10001 to CH4=- (empty), VOLTS=200, AMPS=10")
+                Return
         End Select
+        Console.WriteLine("applied " & setting_text)
     End Sub
 
     Private Sub serve(ByVal client As TcpClient)
