@@ -54,6 +54,7 @@ Public Class instrument_standin
     ''' </summary>
     Public Function query(ByVal command As String) As String
         Using link As New TcpClient("127.0.0.1", 10733)
+            link.ReceiveTimeout = 5000
             Dim send_data As Byte() = System.Text.Encoding.ASCII.GetBytes(command & vbLf)
             link.GetStream.Write(send_data, 0, send_data.Length)
             Return New IO.StreamReader(link.GetStream).ReadLine()
