@@ -73,8 +73,9 @@ Public Module SLAB_CP2110
     End Function
 
     Public Function HidUart_SetTimeouts(ByVal device As IntPtr, ByVal read_timeout As Integer, ByVal write_timeout As Integer) As HID_UART_STATUS
-        open_bridge(device).read_timeout = read_timeout
-        open_bridge(device).link.SendTimeout = write_timeout
+        Dim opened As bridge = open_bridge(device)
+        opened.read_timeout = read_timeout
+        opened.link.SendTimeout = write_timeout
         Return HID_UART_STATUS.HID_UART_SUCCESS
     End Function
 
@@ -89,9 +90,10 @@ Public Module SLAB_CP2110
     ''' first byte. A timeout of 0 returns at once, possibly with nothing.
     ''' </summary>
     Public Function HidUart_Read(ByVal device As IntPtr, ByVal buffer() As Byte, ByVal num_bytes_to_read As Integer, ByRef num_bytes_read As Integer) As HID_UART_STATUS
-        Dim link As TcpClient = open_bridge(device).link
+        Dim opened As bridge = open_bridge(device)
+        Dim link As TcpClient = opened.link
         Dim waited As Stopwatch = Stopwatch.StartNew()
-        Do While ((link.Available = 0) And (waited.ElapsedMilliseconds < open_bridge(device).read_timeout))
+        Do While ((link.Available = 0) And (waited.ElapsedMilliseconds < opened.read_timeout))
             Threading.Thread.Sleep(1)
         Loop
         num_bytes_read = 0

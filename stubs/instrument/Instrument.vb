@@ -179,9 +179,11 @@ Module Instrument
     End Function
 
     Private Function setting(ByVal key As String) As String
-        Dim value As String = "0"
-        settings.TryGetValue(key, value)
-        Return If(value, "0")
+        Dim value As String = Nothing
+        If (settings.TryGetValue(key, value)) Then
+            Return value
+        End If
+        Return "0"
     End Function
 
     ''' <summary>
