@@ -75,6 +75,25 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Over RS232 each command goes out a character at a time and each reply is read as a line.
+    ''' </summary>
+    <Fact>
+    Public Sub rs232_connect_runs_over_the_serial_line()
+        Using standin As New instrument_standin("CH1=-", "CH2=WD,2002", "CH3=-", "CH4=-"), form As Form1 = open_form()
+            form.RS232PortBox.SelectedIndex = form.RS232PortBox.Items.Add(standin.serial_line())
+            Assert.True(form.RadioButton_RS232.Checked)
+            Assert.Empty(click(form.Button_Connect))
+            Assert.Equal("PA900 stand-in,0,1.0.0", form.Label_Connect_Info.Text)
+            Assert.False(form.RadioButton_CH1.Visible)
+            Assert.Equal("CH2: WD, Serial 2002", form.RadioButton_CH2.Text)
+            Assert.Equal("DISCONNECT", form.Button_Connect.Text)
+            click(form.Button_Adjust)
+            start_step(form, standin)
+            Assert.True(wait_for(Function() standin.lines().Contains("CALZERO,2,0")))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub rs232_port_that_cannot_open_shows_the_error()
         Using form As Form1 = open_form()

@@ -10,6 +10,7 @@ Public Class instrument_standin
     Implements IDisposable
 
     Dim standin_process As Process
+    Dim bridge_process As Process
     Dim written As New List(Of String)
 
     Public Sub New(ParamArray settings() As String)
@@ -61,9 +62,23 @@ Public Class instrument_standin
         End Using
     End Function
 
+    ''' <summary>
+    ''' Starts the serial line to the stand-in, as the README starts it: socat bridges a pseudo-terminal to
+    ''' the stand-in's port. Returns the line's port name.
+    ''' </summary>
+    Public Function serial_line() As String
+        Dim port_name As String = IO.Path.Combine(IO.Path.GetTempPath(), "pa900_serial_line")
+        IO.File.Delete(port_name)
+        bridge_process = Process.Start("socat", "pty,raw,echo=0,link=" & port_name & " tcp:127.0.0.1:10733")
+        Assert.True(ui.wait_for(Function() IO.File.Exists(port_name)), "the serial line did not start")
+        Return port_name
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
-        If (Not standin_process.HasExited) Then standin_process.Kill()
-        standin_process.WaitForExit()
+        For Each started As Process In {bridge_process, standin_process}.Where(Function(p) p IsNot Nothing)
+            If (Not started.HasExited) Then started.Kill()
+            started.WaitForExit()
+        Next
     End Sub
 End Class
 
