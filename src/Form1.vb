@@ -454,7 +454,7 @@ Public Class Form1
                                 send_command(step_adjust_cmd(cmd_index) & "?," & (ch_index + 1).ToString & step_adjust_scale(cmd_index))
                                 ' A reply that is not a number throws, and the handler below stops
                                 ' the whole connect sequence.
-                                scale_v = Single.Parse(receive_response())
+                                scale_v = Single.Parse(receive_response(), Globalization.CultureInfo.InvariantCulture)
                                 starting_scaling(ch_index, cmd_index) = scale_v
                                 present_scaling(ch_index, cmd_index) = scale_v
                             Next
@@ -478,8 +478,8 @@ Public Class Form1
                 End If
             Catch Ex As Exception
                 MessageBox.Show(Ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                connection_status = connect_state.NOT_CONNECTED_STATUS
-                Button_Connect.Text = "CONNECT"
+                ' Whatever link was opened is closed again, so that the next CONNECT can open it.
+                disconnect()
             End Try
         Else
             'Disconnect from unit if connected
@@ -749,43 +749,55 @@ Public Class Form1
         Dim reading_value As Single
         Dim cal_scale_mult As Single
         If (connection_status <> connect_state.NOT_CONNECTED_STATUS) Then
-            send_command("MCR?")
-            ' Ticks do nothing unless bit 0 of the MCR? reply is set.
-            If ((Integer.Parse(receive_response()) And &H1) = 1) Then
-                send_command("READ?,CH" & (cal_chnl + 1).ToString & ":" & step_rdg_fetch(cal_step))
-                reading_value = Single.Parse(receive_response())
-                TextBox_Actual_Reading.Text = reading_value.ToString(reading_format_string)
-                send_command(step_adjust_cmd(cal_step) & "?," & (cal_chnl + 1).ToString & step_adjust_scale(cal_step))
-                present_scaling(cal_chnl, cal_step) = Single.Parse(receive_response())
-                set_adjustment_text()
-                ' adjust_delay makes adjustments alternate with readings. After a zero or scale
-                ' command is sent, the next ready tick only refreshes the display and clears the
-                ' flag, so every adjustment is judged on a reading taken after it.
-                If ((Not adjust_delay) And (step_is_dc_zero(cal_step) = True)) Then
-                    ' On DC zero steps the zero command repeats on every second ready tick until
-                    ' FINISH is pressed. There is no manual control for these steps.
-                    send_command(step_adjust_cmd(cal_step) & "," & (cal_chnl + 1).ToString & step_adjust_zero(cal_step))
-                    adjust_delay = True
-                ElseIf ((Not adjust_delay) And CheckBox_Auto_Adjust.Checked) Then
-                    ' Auto adjust applies half of the remaining ratio error on each pass, so
-                    ' repeated passes close in on the target. For example, a target of 10 and a
-                    ' reading of 9.9 give (10/9.9 - 1) * 0.5 + 1 ≈ 1.00505.
-                    cal_scale_mult = ((Single.Parse(TextBox_Target_Level.Text) / reading_value) - 1) * 0.5 + 1
-                    ' Auto adjust switches itself off, and sends nothing, if one step's multiplier
-                    ' falls outside 0.95 to 1.05. It does the same if the new total scaling would
-                    ' move more than 5% from the value read at connect or last save. For example,
-                    ' a multiplier of 1.04 on a present/start ratio of 1.02 gives 1.0608, which
-                    ' stops it.
-                    If ((cal_scale_mult < 0.95) Or (cal_scale_mult > 1.05) Or (((cal_scale_mult * present_scaling(cal_chnl, cal_step)) / starting_scaling(cal_chnl, cal_step) < 0.95)) Or (((cal_scale_mult * present_scaling(cal_chnl, cal_step)) / starting_scaling(cal_chnl, cal_step)) > 1.05)) Then
-                        CheckBox_Auto_Adjust.Checked = False
-                    Else
-                        send_command(step_adjust_cmd(cal_step) & "," & (cal_chnl + 1).ToString & step_adjust_scale(cal_step) & "," & (cal_scale_mult).ToString)
+            ' Polling pauses during the tick, so an error shown while a reply is awaited is shown
+            ' once. It resumes only when all of the tick's replies were read.
+            Timer1.Stop()
+            Try
+                send_command("MCR?")
+                ' Ticks do nothing unless bit 0 of the MCR? reply is set.
+                If ((Integer.Parse(receive_response()) And &H1) = 1) Then
+                    send_command("READ?,CH" & (cal_chnl + 1).ToString & ":" & step_rdg_fetch(cal_step))
+                    reading_value = Single.Parse(receive_response(), Globalization.CultureInfo.InvariantCulture)
+                    TextBox_Actual_Reading.Text = reading_value.ToString(reading_format_string)
+                    send_command(step_adjust_cmd(cal_step) & "?," & (cal_chnl + 1).ToString & step_adjust_scale(cal_step))
+                    present_scaling(cal_chnl, cal_step) = Single.Parse(receive_response(), Globalization.CultureInfo.InvariantCulture)
+                    set_adjustment_text()
+                    ' adjust_delay makes adjustments alternate with readings. After a zero or scale
+                    ' command is sent, the next ready tick only refreshes the display and clears the
+                    ' flag, so every adjustment is judged on a reading taken after it.
+                    If ((Not adjust_delay) And (step_is_dc_zero(cal_step) = True)) Then
+                        ' On DC zero steps the zero command repeats on every second ready tick until
+                        ' FINISH is pressed. There is no manual control for these steps.
+                        send_command(step_adjust_cmd(cal_step) & "," & (cal_chnl + 1).ToString & step_adjust_zero(cal_step))
                         adjust_delay = True
+                    ElseIf ((Not adjust_delay) And CheckBox_Auto_Adjust.Checked) Then
+                        ' Auto adjust applies half of the remaining ratio error on each pass, so
+                        ' repeated passes close in on the target. For example, a target of 10 and a
+                        ' reading of 9.9 give (10/9.9 - 1) * 0.5 + 1 ≈ 1.00505.
+                        cal_scale_mult = ((Single.Parse(TextBox_Target_Level.Text) / reading_value) - 1) * 0.5 + 1
+                        ' Auto adjust switches itself off, and sends nothing, if one step's multiplier
+                        ' falls outside 0.95 to 1.05. It does the same if the new total scaling would
+                        ' move more than 5% from the value read at connect or last save. For example,
+                        ' a multiplier of 1.04 on a present/start ratio of 1.02 gives 1.0608, which
+                        ' stops it.
+                        If ((cal_scale_mult < 0.95) Or (cal_scale_mult > 1.05) Or (((cal_scale_mult * present_scaling(cal_chnl, cal_step)) / starting_scaling(cal_chnl, cal_step) < 0.95)) Or (((cal_scale_mult * present_scaling(cal_chnl, cal_step)) / starting_scaling(cal_chnl, cal_step)) > 1.05)) Then
+                            CheckBox_Auto_Adjust.Checked = False
+                        Else
+                            send_command(step_adjust_cmd(cal_step) & "," & (cal_chnl + 1).ToString & step_adjust_scale(cal_step) & "," & (cal_scale_mult).ToString(Globalization.CultureInfo.InvariantCulture))
+                            adjust_delay = True
+                        End If
+                    Else
+                        adjust_delay = False
                     End If
-                Else
-                    adjust_delay = False
                 End If
-            End If
+                Timer1.Start()
+            Catch Ex As Exception
+                ' A reply that is lost or not a number stops the polling. An error that
+                ' receive_response has already shown and disconnected on is not shown again.
+                If (connection_status <> connect_state.NOT_CONNECTED_STATUS) Then
+                    MessageBox.Show(Ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+            End Try
         Else
             Timer1.Stop()
         End If

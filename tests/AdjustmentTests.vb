@@ -162,4 +162,42 @@ Public Class AdjustmentTests
             Assert.Equal("1", standin.query("CALSCALE?,1,0,1"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' An instrument that stops answering while a step polls: the error is shown once and the program
+    ''' goes on, disconnected.
+    ''' </summary>
+    <Fact>
+    Public Sub instrument_lost_during_a_step_shows_one_error_and_disconnects()
+        Using standin As New instrument_standin("CH1=AD,10001"), form As Form1 = connect_and_start_step_4(standin)
+            Dim shown As List(Of String) = closing_message_boxes(Sub()
+                                                                     standin.Dispose()
+                                                                     wait_for(Function() form.Button_Connect.Text = "CONNECT")
+                                                                     wait_for(Function() False, 500)
+                                                                 End Sub)
+            Assert.Single(shown)
+            Assert.Equal("CONNECT", form.Button_Connect.Text)
+            Assert.False(form.GroupBox_Adjustment.Visible)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Where the decimal separator is a comma, the instrument's replies are still read, and the
+    ''' multipliers still sent, with its decimal point.
+    ''' </summary>
+    <Fact>
+    Public Sub auto_adjust_works_where_the_decimal_separator_is_a_comma()
+        Dim culture_before As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Using standin As New instrument_standin("CH1=AD,10001", "VOLTS=200"), form As Form1 = connect_and_start_step_4(standin)
+                form.CheckBox_Auto_Adjust.Checked = True
+                Assert.True(wait_for(Function() form.TextBox_Actual_Reading.Text = "200,000", 20000))
+                Assert.NotEmpty(scale_commands(standin))
+                Assert.All(scale_commands(standin), Sub(sent) Assert.Matches("^CALSCALE,1,0,1,[01]\.\d+$", sent))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture_before
+        End Try
+    End Sub
 End Class

@@ -46,6 +46,34 @@ Public Class ConnectTests
     End Sub
 
     ''' <summary>
+    ''' A device at the address that answers every command with "?": the connect fails at its first
+    ''' channel reply, and the link that was opened is closed again.
+    ''' </summary>
+    <Fact>
+    Public Sub lan_connect_failing_on_a_reply_closes_the_link()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 10733)
+        listener.Start()
+        Try
+            Dim device As Task = Task.Run(Sub()
+                                              Using link As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                                                  link.ReceiveTimeout = 10000
+                                                  Dim link_reader As New IO.StreamReader(link.GetStream)
+                                                  Do While (link_reader.ReadLine() IsNot Nothing)
+                                                      link.GetStream.Write({63, 10}, 0, 2)
+                                                  Loop
+                                              End Using
+                                          End Sub)
+            Using form As Form1 = open_form()
+                assert_error_leaves_disconnected(form, connect_lan(form))
+                Assert.True(device.Wait(5000), "the link is still open")
+                Assert.Equal("", form.Label_Connect_Info.Text)
+            End Using
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' USB and GPIB reach the instrument through their libraries' stand-ins when PA900_STANDIN names
     ''' it, and fail as the real libraries do when nothing is attached.
     ''' </summary>

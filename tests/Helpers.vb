@@ -100,6 +100,13 @@ Public Module ui
     ''' texts.
     ''' </summary>
     Public Function click(ByVal button As Button) As List(Of String)
+        Return closing_message_boxes(AddressOf button.PerformClick)
+    End Function
+
+    ''' <summary>
+    ''' Runs the action and closes each message box that it opens; returns their captions and texts.
+    ''' </summary>
+    Public Function closing_message_boxes(ByVal action As Action) As List(Of String)
         Dim shown As New List(Of String)
         Dim closer As New Timer()
         closer.Interval = 100
@@ -111,7 +118,7 @@ Public Module ui
                                     Next
                                 End Sub
         closer.Start()
-        button.PerformClick()
+        action()
         closer.Dispose()
         Return shown
     End Function
