@@ -262,8 +262,8 @@ Public Class Form1
                 enet_stream_reader = New System.IO.StreamReader(enet_socket.GetStream)
                 receive_data = enet_stream_reader.ReadLine
             ElseIf (connection_status = connect_state.USB_CONNECTED_STATUS) Then
-                Dim timer1 As Stopwatch
-                timer1 = Stopwatch.StartNew()
+                Dim read_timer As Stopwatch
+                read_timer = Stopwatch.StartNew()
                 Dim completed As Boolean = False
                 ' Reads come in chunks of up to 1024 bytes and are scanned for LF. Bytes before
                 ' the LF are kept, and any bytes after it in the same chunk are dropped.
@@ -285,8 +285,8 @@ Public Class Form1
                     receive_data = receive_data & System.Text.Encoding.ASCII.GetString(usbinbuffer, 0, scanbyte_count)
                     ' After 2000 ms without an LF, Exit Try skips the trim, so Nothing is returned
                     ' with no message and no disconnect.
-                    If (timer1.ElapsedMilliseconds > 2000) Then
-                        timer1.Stop()
+                    If (read_timer.ElapsedMilliseconds > 2000) Then
+                        read_timer.Stop()
                         Exit Try
                     End If
                 Loop
