@@ -157,7 +157,7 @@ Public Class Form1
     Dim channel_button_abort_text As String = "ABORT" & vbNewLine & "ADJUSTMENTS"
     Dim adjust_button_use As adjust_button_uses
 
-    Private Sub Form1_Load(sender As [Object], e As EventArgs) Handles MyBase.Load
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = Me.Text & " v1.0.2"
 
         'Fill the Virtual COM port name list
