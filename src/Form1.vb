@@ -419,7 +419,7 @@ Public Class Form1
                         con_check = receive_response()
                         ' The first reply character gives the channel type, and U, B, K and V also
                         ' count as A channels. Index 0 of chnl_type_char is never compared.
-                        For con_check_index = 1 To 4 Step 1
+                        For con_check_index = channel_type.A_CHANNEL To channel_type.L_CHANNEL Step 1
                             If (con_check(0) = chnl_type_char(con_check_index)) Then
                                 chnl_type(ch_index) = con_check_index
                                 Exit For
@@ -430,7 +430,7 @@ Public Class Form1
                         Next
                         ' The second character gives the current type, and T counts as D. Index 0
                         ' of current_type_char is never compared, so X maps to X_CURRENT.
-                        For con_check_index = 1 To 3 Step 1
+                        For con_check_index = channel_current_type.H_CURRENT To channel_current_type.X_CURRENT Step 1
                             If (con_check(1) = current_type_char(con_check_index)) Then
                                 current_type(ch_index) = con_check_index
                                 Exit For
@@ -450,7 +450,7 @@ Public Class Form1
                             chnl_sernum(ch_index) = con_check.Substring(3)
                             ' All 12 step values are read at connect. These become both the
                             ' baseline and the present value for every step.
-                            For cmd_index = 0 To 11 Step 1
+                            For cmd_index = cal_steps.STEP_V_ZERO To cal_steps.STEP_A_5 Step 1
                                 send_command(step_adjust_cmd(cmd_index) & "?," & (ch_index + 1).ToString & step_adjust_scale(cmd_index))
                                 ' A reply that is not a number throws, and the handler below stops
                                 ' the whole connect sequence.
@@ -642,7 +642,7 @@ Public Class Form1
             Dim cmd_index As Integer
             ' Aborting discards the values read during the run, so the display goes back to the
             ' values from connect or the last save.
-            For cmd_index = 0 To 11 Step 1
+            For cmd_index = cal_steps.STEP_V_ZERO To cal_steps.STEP_A_5 Step 1
                 present_scaling(cal_chnl, cmd_index) = starting_scaling(cal_chnl, cmd_index)
             Next
             send_command("INPSCALE," & (cal_chnl + 1).ToString & ",0,0")
@@ -686,7 +686,7 @@ Public Class Form1
             send_command("CALSAVE," & (cal_chnl + 1).ToString)
             ' After CALSAVE the saved values become the new baseline for the percentage display
             ' and the auto adjust ±5% limit.
-            For cmd_index = 0 To 11 Step 1
+            For cmd_index = cal_steps.STEP_V_ZERO To cal_steps.STEP_A_5 Step 1
                 starting_scaling(cal_chnl, cmd_index) = present_scaling(cal_chnl, cmd_index)
             Next
             GroupBox_Adjustment.Visible = False
